@@ -92,7 +92,7 @@ Public Class QuickSilver
 
     End Sub
 
-    Public Sub keyDown(ByVal sender As Object, ByVal e As GTA.KeyEventArgs) Handles Me.KeyDown
+    Public Sub keyDown(ByVal sender As Object, ByVal e As GTA.KeyEventArgs) Handles MyBase.KeyDown
 
         If e.Key = QuickSilverKey Then
             QuickSilverOn = Not QuickSilverOn
@@ -199,7 +199,7 @@ Public Class QuickSilver
             End If
     End Sub
 
-            Public Sub keyUp(ByVal sender As Object, ByVal e As GTA.KeyEventArgs) Handles Me.KeyUp
+            Public Sub keyUp(ByVal sender As Object, ByVal e As GTA.KeyEventArgs) Handles MyBase.KeyUp
             End Sub
 
     Public Sub Effects(ByVal EffectsPed As Ped)
