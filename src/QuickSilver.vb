@@ -107,7 +107,7 @@ Public Class QuickSilver
                 msg("The Flash!!!", 2000)
             ElseIf Not QuickSilverOn Then
                 If UseQuickSilverModel Then
-                    Player.Model = (New Model("m_y_cowboy_01"))
+                    Player.Model = (New Model("player"))
                 End If
                 ' Tasks are cleared before the animation rates go back to 1.0, so no action keeps
                 ' running at the boosted rate.
@@ -219,7 +219,6 @@ Public Class QuickSilver
     Private Sub general_tick(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Tick
 
         ' While slow motion is on and the scale is exactly 0.0, TimeScaleZero flips on each pass.
-        ' Enemy_Tick performs the same flip.
         If TimeScaleOn Then
             If TimeScale = 0.0 Then
                 TimeScaleZero = Not TimeScaleZero
@@ -334,12 +333,6 @@ Public Class QuickSilver
             If enemyPed.isIdle Then
                 enemyPed.StartKillingSpree(True)
                 enemyPed.Task.FightAgainst(Player.Character)
-            End If
-        End If
-
-        If TimeScaleOn Then
-            If TimeScale = 0.0 Then
-                TimeScaleZero = Not TimeScaleZero
             End If
         End If
 
