@@ -18,6 +18,11 @@ Public Module Games
     Public Function Called(line As String) As Boolean
         Return Native.Function.Calls.Contains(line)
     End Function
+
+    ' How many glow effects were triggered on the ped with this number.
+    Public Function EffectCalls(ped As Integer) As Integer
+        Return Native.Function.Calls.Where(Function(line) line.StartsWith("TRIGGER_PTFX_ON_PED_BONE qub_merge_yellow, " & ped & ",")).Count()
+    End Function
 End Module
 
 Public Class StartTests

@@ -2,10 +2,6 @@ Imports GTA
 Imports Xunit
 
 Public Class SuperSpeedTests
-    Private Function Effects(ped As Integer) As Integer
-        Return Native.Function.Calls.Where(Function(line) line.StartsWith("TRIGGER_PTFX_ON_PED_BONE qub_merge_yellow, " & ped & ",")).Count()
-    End Function
-
     <Fact>
     Public Sub QuickSilverKeyTurnsSuperSpeedOnAndOff()
         Dim player = StartGame().Player
@@ -44,7 +40,7 @@ Public Class SuperSpeedTests
         Assert.Equal(-8, player.Position.X, 3)
         Assert.Equal(0, player.Position.Y, 3)
         Assert.True(Called("set_char_all_anims_speed 1, 1.75"))
-        Assert.Equal(8, Effects(1))
+        Assert.Equal(8, EffectCalls(1))
     End Sub
 
     <Fact>
@@ -64,7 +60,7 @@ Public Class SuperSpeedTests
         Host.Run("key M")
         Host.Run("hold game 1")
         Host.Run("tick")
-        Assert.Equal(0, Effects(1))
+        Assert.Equal(0, EffectCalls(1))
     End Sub
 
     <Fact>
