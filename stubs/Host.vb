@@ -43,18 +43,12 @@ Public NotInheritable Class Host
         Select Case words(0)
             Case "key"
                 For Each script In scripts
-                    script.RaiseKey(CType([Enum].Parse(GetType(Keys), words(1), True), Keys))
+                    script.RaiseKey(Key(words(1)))
                 Next
-            Case "hold", "release"
-                If words(1) = "game" AndAlso words(0) = "hold" Then
-                    Game.HeldGameKeys.Add(CInt(words(2)))
-                ElseIf words(1) = "game" Then
-                    Game.HeldGameKeys.Remove(CInt(words(2)))
-                ElseIf words(0) = "hold" Then
-                    Game.HeldKeys.Add(CType([Enum].Parse(GetType(Keys), words(1), True), Keys))
-                Else
-                    Game.HeldKeys.Remove(CType([Enum].Parse(GetType(Keys), words(1), True), Keys))
-                End If
+            Case "hold"
+                If words(1) = "game" Then Game.HeldGameKeys.Add(CInt(words(2))) Else Game.HeldKeys.Add(Key(words(1)))
+            Case "release"
+                If words(1) = "game" Then Game.HeldGameKeys.Remove(CInt(words(2))) Else Game.HeldKeys.Remove(Key(words(1)))
             Case "tick"
                 For i = 1 To If(words.Length > 1, CInt(words(1)), 1)
                     For Each script In scripts
@@ -73,6 +67,10 @@ Public NotInheritable Class Host
         End Select
     End Sub
 
+    Private Shared Function Key(name As String) As Keys
+        Return CType([Enum].Parse(GetType(Keys), name, True), Keys)
+    End Function
+
     Public Shared Function State() As List(Of String)
         Dim lines As New List(Of String) From {"time scale " & Native.Function.Text(Game.TimeScale)}
         For Each ped In World.GetAllPeds()
@@ -80,7 +78,7 @@ Public NotInheritable Class Host
             lines.Add("ped " & ped.Number & If(ped Is Game.LocalPlayer.Character, " (player)", "") & ": model " & ped.Model.Name &
                       ", position " & String.Join(", ", {ped.Position.X, ped.Position.Y, ped.Position.Z}.Select(AddressOf Native.Function.Text)) &
                       ", heading " & Native.Function.Text(ped.Heading) & ", health " & ped.Health & ", armour " & ped.Armor &
-                      ", ragdoll " & ped.isRagdoll & ", blip " & If(ped.HasBlip Is Nothing, "none", "colour " & CInt(ped.HasBlip.Color)) &
+                      ", ragdoll " & ped.isRagdoll & ", blip " & If(ped.AttachedBlip Is Nothing, "none", "colour " & CInt(ped.AttachedBlip.Color)) &
                       ", task " & If(ped.isIdle, "none", "fighting ped " & ped.Task.Target.Number) &
                       ", weapons " & If(weapons.Any(), String.Join(", ", weapons), "none"))
         Next

@@ -143,14 +143,14 @@ Namespace GTA
             Proofs = {a, b, c, d, e}
         End Sub
 
-        Friend ReadOnly Property HasBlip As Blip
+        Friend ReadOnly Property AttachedBlip As Blip
             Get
                 Return If(blip IsNot Nothing AndAlso blip.Exists, blip, Nothing)
             End Get
         End Property
 
         Public Function AttachBlip() As Blip
-            If HasBlip Is Nothing Then blip = New Blip()
+            If AttachedBlip Is Nothing Then blip = New Blip()
             Return blip
         End Function
 

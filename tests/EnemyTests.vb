@@ -9,14 +9,20 @@ Public Class EnemyTests
         Return World.GetAllPeds().Last()
     End Function
 
+    ' Starts a new game and spawns the enemy with the spawn key.
+    Private Function StartWithEnemy(Optional ini As String = Nothing) As QuickSilver
+        Dim script = StartGame(ini)
+        Host.Run("key PageDown")
+        Return script
+    End Function
+
     Private Function Kicked() As Boolean
         Return Native.Function.Calls.Any(Function(line) line.StartsWith("damage_char"))
     End Function
 
     <Fact>
     Public Sub SpawnKeyMakesOneArmedEnemy()
-        Dim script = StartGame()
-        Host.Run("key PageDown")
+        Dim script = StartWithEnemy()
         Dim enemy = script.enemyPed
         Assert.True(Called("PRINT_STRING_WITH_LITERAL_STRING_NOW STRING, Creating New enemy, 2000, 1"))
         Assert.InRange(enemy.Position.DistanceTo(script.Player.Character.Position), 0, 50)
@@ -34,15 +40,13 @@ Public Class EnemyTests
 
     <Fact>
     Public Sub EnemyIsUnarmedWithoutEnemyEnableWeapons()
-        StartGame("[General]" & vbLf & "EnemyEnableWeapons=0")
-        Host.Run("key PageDown")
+        StartWithEnemy("[General]" & vbLf & "EnemyEnableWeapons=0")
         Assert.EndsWith("weapons none", Host.State()(2))
     End Sub
 
     <Fact>
     Public Sub EnemyKicksANearPasserBy()
-        Dim script = StartGame()
-        Host.Run("key PageDown")
+        Dim script = StartWithEnemy()
         Dim enemy = script.enemyPed
         Dim victim = PasserBy(enemy, 1)
         Dim start = victim.Position
@@ -60,17 +64,14 @@ Public Class EnemyTests
 
     <Fact>
     Public Sub FarPasserByIsNeverKicked()
-        StartGame()
-        Host.Run("key PageDown")
-        Dim victim = PasserBy(World.GetAllPeds()(1), 10)
+        Dim victim = PasserBy(StartWithEnemy().enemyPed, 10)
         Host.Run("tick 300")
         Assert.False(victim.isRagdoll OrElse Kicked())
     End Sub
 
     <Fact>
     Public Sub LivingEnemyFightsOnAtItsOwnRatesAndGlows()
-        Dim script = StartGame()
-        Host.Run("key PageDown")
+        Dim script = StartWithEnemy()
         script.enemyPed.Task.ClearAllImmediately()
         Host.Run("tick")
         Assert.Contains("task fighting ped 1", Host.State()(2))
@@ -85,8 +86,7 @@ Public Class EnemyTests
 
     <Fact>
     Public Sub DeadEnemyLosesItsBlipAndKicksNoOne()
-        Dim script = StartGame()
-        Host.Run("key PageDown")
+        Dim script = StartWithEnemy()
         script.enemyPed.Health = 0
         Dim victim = PasserBy(script.enemyPed, 1)
         Host.Run("tick 300")
