@@ -266,11 +266,14 @@ Public Class QuickSilver
                 ' motion lasts.
                 msg("FlashTime", 2000)
                 ' -25 lies outside the 0.0 to 1.0 key range. The slow-motion-off branch writes it
-                ' every tick, so it marks the first tick after slow motion is switched on.
+                ' every tick, so it marks the first tick after slow motion is switched on, which
+                ' starts slow motion at 0.2.
                 If TimeScale = -25 Then 'To avoid wrong speed set to enemies on re-enter
                     Native.Function.Call("SET_CHAR_ALL_ANIMS_SPEED", Player.Character, 18.372F)
                     Native.Function.Call("Set_Char_Move_Anim_Speed_Multiplier", Player.Character, 12.9638F)
                     Native.Function.Call("Set_Char_Climb_Anim_Rate", Player.Character, 15.4876F)
+                    TimeScale = 0.2
+                    Game.TimeScale = TimeScale
                 End If
                 ' The scale moves by 0.1 per tick while a key is held. Holding increase for eight
                 ' ticks takes 0.2 up to 1.0.

@@ -86,10 +86,10 @@ Public Class SuperSpeedTests
 
         Host.Run("key R")
         Host.Run("tick")
-        Assert.Equal(-25.0F, Game.TimeScale)
+        Assert.Equal(0.2, Game.TimeScale, 3)
         Assert.True(Called("PRINT_STRING_WITH_LITERAL_STRING_NOW STRING, FlashTime, 2000, 1"))
         Host.Run("hold E")
-        Host.Run("tick 300")
+        Host.Run("tick 10")
         Assert.Equal(1.0F, Game.TimeScale)
 
         Host.Run("release E")
