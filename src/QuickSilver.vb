@@ -34,6 +34,7 @@ Public Class QuickSilver
     Public PedModel As New Model("m_y_cowboy_01")
     Public allyPed As Ped = Nothing
     Public enemyPed As Ped = Nothing
+    Public enemyBlip As Blip = Nothing
 #End Region
 
 #Region " Decisions And Times "
@@ -159,8 +160,8 @@ Public Class QuickSilver
                 ' ToGround drops the spawn point onto the ground.
                 enemyPed = World.CreatePed(PedModel, tmpPos.ToGround())
                 If Exists(enemyPed) Then
-                    enemyPed.AttachBlip()
-                    enemyPed.AttachBlip.Color = CType(3, BlipColor)
+                    enemyBlip = enemyPed.AttachBlip()
+                    enemyBlip.Color = CType(3, BlipColor)
                     enemyPed.BecomeMissionCharacter()
                     enemyPed.CurrentRoom = Player.Character.CurrentRoom
                     enemyPed.SetPathfinding(True, True, True)
@@ -344,8 +345,8 @@ Public Class QuickSilver
         If QuickSilverEnemy Then
             If Exists(enemyPed) Then
                 If enemyPed.isDead AndAlso Not enemyPed.isAlive Then
-                    If enemyPed.AttachBlip().Exists Then
-                        enemyPed.AttachBlip().Delete()
+                    If enemyBlip.Exists Then
+                        enemyBlip.Delete()
                     End If
                 End If
                 If EffectsEnabled = True Then
@@ -394,7 +395,7 @@ Public Class QuickSilver
                                 End If
 
                                 If enemyPed.Animation.isPlaying(animset, encodedstring1) OrElse enemyPed.Animation.isPlaying(animset, encodedstring2) Then
-                                    If (Ped.Position.DistanceTo(enemyPed.GetBonePosition(CType(1232, Bone))) <> 0.0F OrElse Not Ped.Position.DistanceTo(enemyPed.GetBonePosition(CType(1219, Bone))) = 0.0F) < 1.0 Then
+                                    If Ped.Position.DistanceTo(enemyPed.GetBonePosition(CType(1232, Bone))) < 1.0 OrElse Ped.Position.DistanceTo(enemyPed.GetBonePosition(CType(1219, Bone))) < 1.0 Then
                                         ' The enemy turns to face the victim and lunges. The
                                         ' victim is then pushed along the enemy's facing by the
                                         ' same Speed the player uses, so the kick weakens as the

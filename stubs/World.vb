@@ -150,7 +150,7 @@ Namespace GTA
         End Property
 
         Public Function AttachBlip() As Blip
-            If AttachedBlip Is Nothing Then blip = New Blip()
+            blip = New Blip()
             Return blip
         End Function
 

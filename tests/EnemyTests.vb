@@ -48,7 +48,7 @@ Public Class EnemyTests
     Public Sub EnemyKicksANearPasserBy()
         Dim script = StartWithEnemy()
         Dim enemy = script.enemyPed
-        Dim victim = PasserBy(enemy, 1)
+        Dim victim = PasserBy(enemy, 0.5)
         Dim start = victim.Position
         For i = 1 To 300
             If victim.isRagdoll Then Exit For
