@@ -32,7 +32,6 @@ Namespace GTA
 
         Public Function Exists(x As Object) As Boolean
             If TypeOf x Is Ped Then Return Not CType(x, Ped).Deleted
-            If TypeOf x Is Blip Then Return CType(x, Blip).Exists
             Return x IsNot Nothing
         End Function
 
