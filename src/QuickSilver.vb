@@ -20,9 +20,9 @@ Public Class QuickSilver
     Dim iniFile As String
     Dim QuickSilverKey As Integer ' DEFAULT QUICKSILVER ACTIVATION KEY
     Dim Speed As Integer
-    Dim bTimeScale As Integer
-    Dim bTimeScaleIncrease As Integer
-    Dim bTimeScaleDecrease As Integer
+    Dim TimeScaleKey As Integer
+    Dim TimeScaleIncreaseKey As Integer
+    Dim TimeScaleDecreaseKey As Integer
     Dim EnemySpawnKey As Integer
     Private Group As Group = Player.Group
     Public UseQuickSilverModel As Boolean = False
@@ -80,9 +80,9 @@ Public Class QuickSilver
         UseQuickSilverModel = Settings.GetValueKey("UseQuickSilverModel", "Main", "1") = "1"
         EnemySpawnKey = Settings.GetValueKey("EnemySpawnKey", "Main", Keys.PageDown)
         Speed = Settings.GetValueKey("Speed", "General", Keys.Back)
-        bTimeScale = Settings.GetValueKey("bTimeScale", "General", Keys.R)
-        bTimeScaleIncrease = Settings.GetValueKey("bTimeScaleIncrease", "General", Keys.E)
-        bTimeScaleDecrease = Settings.GetValueKey("bTimeScaleDecrease", "General", Keys.Q)
+        TimeScaleKey = Settings.GetValueKey("bTimeScale", "General", Keys.R)
+        TimeScaleIncreaseKey = Settings.GetValueKey("bTimeScaleIncrease", "General", Keys.E)
+        TimeScaleDecreaseKey = Settings.GetValueKey("bTimeScaleDecrease", "General", Keys.Q)
         EffectsEnabled = Settings.GetValueString("EffectsEnabled", "General", "1") = "1"
         EnemyEnableWeapons = Settings.GetValueString("EnemyEnableWeapons", "General", "1") = "1"
 
@@ -138,7 +138,7 @@ Public Class QuickSilver
 
         ' Slow motion can only be toggled while super-speed is on.
         If QuickSilverOn Then
-            If e.Key = bTimeScale Then
+            If e.Key = TimeScaleKey Then
                 TimeScaleOn = Not TimeScaleOn
             End If
         End If
@@ -278,10 +278,10 @@ Public Class QuickSilver
                 End If
                 ' The scale moves by 0.1 per tick while a key is held. Holding increase for eight
                 ' ticks takes 0.2 up to 1.0.
-                If Game.isKeyPressed(bTimeScaleIncrease) Then
+                If Game.isKeyPressed(TimeScaleIncreaseKey) Then
                     TimeScale += 0.1
                     If TimeScale > 1.0 Then TimeScale = 1.0
-                ElseIf Game.isKeyPressed(bTimeScaleDecrease) Then
+                ElseIf Game.isKeyPressed(TimeScaleDecreaseKey) Then
                     TimeScale -= 0.1
                     If TimeScale < 0.0 Then TimeScale = 0.0
                 End If
