@@ -364,12 +364,11 @@ Public Class QuickSilver
                     DecisionTaken = False
                 End If
 
-            Dim mAllObjects As Ped() = Nothing
             ' Every ped in the world is scanned on each tick.
-            mAllObjects = World.GetAllPeds()
+            Dim allPeds As Ped() = World.GetAllPeds()
 
-            If Exists(mAllObjects) = True Then
-                For Each Ped As Ped In mAllObjects
+            If Exists(allPeds) = True Then
+                For Each Ped As Ped In allPeds
                     ' This skips the enemy itself, dead peds and peds in vehicles, and it runs
                     ' only while the enemy is alive.
                     If Exists(Ped) = True AndAlso Ped <> enemyPed AndAlso enemyPed.isAlive AndAlso Not enemyPed.isDead AndAlso Ped.isAlive AndAlso Not Exists(Ped.CurrentVehicle) Then
@@ -380,8 +379,8 @@ Public Class QuickSilver
                                 enemyPed.PreventRagdoll = True
                                 enemyPed.isRagdoll = False
 
-                                Dim encodedstring1 As String = "lowblow_r"
-                                Dim encodedstring2 As String = "lowblow_l"
+                                Dim lowblowRight As String = "lowblow_r"
+                                Dim lowblowLeft As String = "lowblow_l"
                                 Dim animset As New AnimationSet("melee_player_unarmed")
                                 ' The animation set is requested before it is played.
                                 Native.Function.Call("REQUEST_ANIMS", animset.Name)
@@ -389,12 +388,12 @@ Public Class QuickSilver
                                 ' Next(0, 2) returns 0 or 1, so the left and right kicks are
                                 ' equally likely.
                                 If rndAnim.Next(0, 2) < 1 Then
-                                    enemyPed.Animation.Play(animset, encodedstring2, 8.0)
+                                    enemyPed.Animation.Play(animset, lowblowLeft, 8.0)
                                 Else
-                                    enemyPed.Animation.Play(animset, encodedstring1, 8.0)
+                                    enemyPed.Animation.Play(animset, lowblowRight, 8.0)
                                 End If
 
-                                If enemyPed.Animation.isPlaying(animset, encodedstring1) OrElse enemyPed.Animation.isPlaying(animset, encodedstring2) Then
+                                If enemyPed.Animation.isPlaying(animset, lowblowRight) OrElse enemyPed.Animation.isPlaying(animset, lowblowLeft) Then
                                     If Ped.Position.DistanceTo(enemyPed.GetBonePosition(CType(1232, Bone))) < 1.0 OrElse Ped.Position.DistanceTo(enemyPed.GetBonePosition(CType(1219, Bone))) < 1.0 Then
                                         ' The enemy turns to face the victim and lunges. The
                                         ' victim is then pushed along the enemy's facing by the
