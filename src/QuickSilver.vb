@@ -79,7 +79,7 @@ Public Class QuickSilver
         QuickSilverKey = Settings.GetValueKey("QuickSilverKey", "Main", Keys.M)
         UseQuickSilverModel = Settings.GetValueKey("UseQuickSilverModel", "Main", "1") = "1"
         EnemySpawnKey = Settings.GetValueKey("EnemySpawnKey", "Main", Keys.PageDown)
-        Speed = Settings.GetValueKey("Speed", "General", Keys.Back)
+        Speed = Settings.GetValueKey("Speed", "General", 8)
         TimeScaleKey = Settings.GetValueKey("bTimeScale", "General", Keys.R)
         TimeScaleIncreaseKey = Settings.GetValueKey("bTimeScaleIncrease", "General", Keys.E)
         TimeScaleDecreaseKey = Settings.GetValueKey("bTimeScaleDecrease", "General", Keys.Q)
