@@ -99,7 +99,7 @@ Public Class QuickSilver
             QuickSilverOn = Not QuickSilverOn
             If QuickSilverOn Then
                 If UseQuickSilverModel Then
-                    Player.Model = (New Model("m_y_cowboy_01"))
+                    Player.Model = New Model("m_y_cowboy_01")
                 End If
                 Player.NeverGetsTired = True
                 ' This resets the character's clothing components after the model may have
@@ -108,7 +108,7 @@ Public Class QuickSilver
                 msg("The Flash!!!", 2000)
             ElseIf Not QuickSilverOn Then
                 If UseQuickSilverModel Then
-                    Player.Model = (New Model("player"))
+                    Player.Model = New Model("player")
                 End If
                 ' Tasks are cleared before the animation rates go back to 1.0, so no action keeps
                 ' running at the boosted rate.
@@ -506,14 +506,14 @@ Public Class QuickSilver
 
 
     Private Function Read_INI_String(ByVal opt As String, _
-    ByVal categoy As String, _
+    ByVal category As String, _
     ByVal def As String) As String
         ' A default is written when the key is missing or empty, and the value is then read back
         ' from the file.
-        If ReadINI(opt, categoy, "") = "" Then
-            WriteINI(opt, categoy, def)
+        If ReadINI(opt, category, "") = "" Then
+            WriteINI(opt, category, def)
         End If
-        Return ReadINI(opt, categoy, def)
+        Return ReadINI(opt, category, def)
     End Function
 
 
